@@ -129,12 +129,12 @@ Public Class SoldaDex
             '***************************
             'Delete both if you don't want file other wise delete in EncryptFile Function
             '***************************    
-            If Direction = eCryptoAction.ActionEncrypt Then
+            If Direction = eCryptoAction.ActionEncrypt AndAlso strFileToEncrypt IsNot Nothing Then
                 Dim fi As New FileInfo(strFileToEncrypt)
                 fi.Delete()
             End If
 
-            If Direction = eCryptoAction.ActionDecrypt Then
+            If Direction = eCryptoAction.ActionDecrypt AndAlso strFileToDecrypt IsNot Nothing Then
                 Dim fi As New FileInfo(strFileToDecrypt)
                 fi.Delete()
             End If
@@ -161,26 +161,26 @@ Public Class SoldaDex
         Dim strPwd As String = GenerateKey()
         My.Computer.FileSystem.WriteAllText(strOutputPath & "s", strPwd, False)
 
-        EncryptOrDecryptFile(strFilePath, strOutputPath, strPwd, eCryptoAction.ActionEncrypt)
+        If Not EncryptOrDecryptFile(strFilePath, strOutputPath, strPwd, eCryptoAction.ActionEncrypt) Then Return False
 
         '****************
         'Delete original file if you don't want
         '****************
 
         My.Computer.FileSystem.DeleteFile(strFilePath, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.DeletePermanently)
-        Return False
+        Return True
 
     End Function
 
     Public Function DecryptFile(ByVal strFilePath As String, ByVal strOutputPath As String, Optional ByVal bolClear As Boolean = True) As Boolean
         Dim strPwd As String = My.Computer.FileSystem.ReadAllText(strFilePath & "s")
-        EncryptOrDecryptFile(strFilePath, strOutputPath, strPwd, eCryptoAction.ActionDecrypt)
+        If Not EncryptOrDecryptFile(strFilePath, strOutputPath, strPwd, eCryptoAction.ActionDecrypt) Then Return False
 
         If bolClear = True Then
             My.Computer.FileSystem.DeleteFile(strFilePath & "s", FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.DeletePermanently)
             My.Computer.FileSystem.DeleteFile(strFilePath, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.DeletePermanently)
         End If
-        Return False
+        Return True
 
     End Function
 
