@@ -69,18 +69,18 @@ Public Class SoldaDex
     End Function
 
     Private Shared Function GenerateKey() As String
-        Dim myRJ As RandomNumberGenerator = RandomNumberGenerator.Create()
+        Dim objRng As RandomNumberGenerator = RandomNumberGenerator.Create()
         Dim intValue As Integer
         Dim intX As Integer
         Dim strKey As String = ""
 
-        intValue = NextSecure(myRJ, 5, 10)
+        intValue = NextSecure(objRng, 5, 10)
         For intX = 0 To intValue
-            intValue = NextSecure(myRJ, 65, 91)
+            intValue = NextSecure(objRng, 65, 91)
             strKey = strKey & Chr(intValue)
-            intValue = NextSecure(myRJ, 97, 123)
+            intValue = NextSecure(objRng, 97, 123)
             strKey = strKey & Chr(intValue)
-            intValue = NextSecure(myRJ, 49, 58)
+            intValue = NextSecure(objRng, 49, 58)
             strKey = strKey & Chr(intValue)
         Next
 
