@@ -116,7 +116,7 @@ Public Class SoldaDex
             While lngBytesProcessed < lngFileLength
                 intBytesRead = fsInput.Read(bytBuffer, 0, 4096)
                 objCryptoStream.Write(bytBuffer, 0, intBytesRead)
-                lngBytesProcessed = lngBytesProcessed + CLng(intBytesRead)
+                lngBytesProcessed = lngBytesProcessed + intBytesRead
             End While
 
             '***************************
